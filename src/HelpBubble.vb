@@ -1666,8 +1666,8 @@ Public NotInheritable Class HelpBubble
                 RHandler.Add(BTN_INFO_REGION, btn_info)
             End If
 
-            ' Uses gp as left by the last OnPaint, so the window region follows the outline from
-            ' the previous paint.
+            ' The window region follows the outline for this show's size and talk spot.
+            BuildOutline()
             Me.Region = RegionFromPath(gp)
 
             ' Shows without activating, so focus stays in the host form.
@@ -1678,7 +1678,6 @@ Public NotInheritable Class HelpBubble
             If Not persistent Then
                 WaitToHideTimer.Start()
             End If
-            Me.Region.Dispose()
         End Sub
 
         Public Property Title() As String
@@ -1764,17 +1763,23 @@ Public NotInheritable Class HelpBubble
             If _defaultButton <> DefaultButtons.None Then DrawButtons(e.Graphics)
 
             ' Draw balloon graphics path...
-            If Me.HelpBubbleType = HelpBubbleWindowTypes.Balloon Then
-                ' The path is rebuilt on every paint for the current talk spot and size. The
-                ' square type is inset 16 px from the top-left corner.
-                gp = GRect.DrawRoundGraphicPaths(New Rectangle(0, 0, Me._width, Me._height), 14, TalkSpot)
-                e.Graphics.DrawPath(p, gp)
-            Else
-                gp = GRect.DrawSquareGraphicPaths(New Rectangle(16, 16, Me._width - 25, Me._height - 25))
-                e.Graphics.DrawPath(p, gp)
-            End If
+            BuildOutline()
+            e.Graphics.DrawPath(p, gp)
 
             MyBase.OnPaint(e)
+        End Sub
+
+        ''' <summary>
+        ''' Rebuilds gp for the window type, current size and talk spot: on every paint, and before
+        ''' Show sets the window region from it.
+        ''' </summary>
+        Private Sub BuildOutline()
+            If Me.HelpBubbleType = HelpBubbleWindowTypes.Balloon Then
+                ' The square type is inset 16 px from the top-left corner.
+                gp = GRect.DrawRoundGraphicPaths(New Rectangle(0, 0, Me._width, Me._height), 14, TalkSpot)
+            Else
+                gp = GRect.DrawSquareGraphicPaths(New Rectangle(16, 16, Me._width - 25, Me._height - 25))
+            End If
         End Sub
 
         ''' <summary>

@@ -524,10 +524,8 @@ Namespace Graphics.Render
                 LoadHTMLHexCharCol()
             End If
 
-            ' The case test reads the character at index 1, so value needs at least two characters
-            ' or Substring throws. Names whose second character is A to Z are looked up with the
-            ' "_" suffix.
-            If value.Substring(1, 1) >= "A" AndAlso value.Substring(1, 1) <= "Z" Then
+            ' Names whose first character is A to Z are looked up with the "_" suffix.
+            If value.Substring(0, 1) >= "A" AndAlso value.Substring(0, 1) <= "Z" Then
                 ' If it is a capital letter, then add a _ character to make sure it is compared to a capitol letter
                 ' Append a trailing _ to try and match the capital vs small letters
                 Return HTMLHexCharCol(value & "_")
@@ -557,7 +555,7 @@ Namespace Graphics.Render
                 .Add("gt", ">")
                 .Add("iexcl", "!")
                 .Add("cent", System.Convert.ToChar(162))
-                .Add("pound", "&")
+                .Add("pound", System.Convert.ToChar(163))
                 .Add("curren", System.Convert.ToChar(164))
                 .Add("yen", System.Convert.ToChar(165))
                 .Add("brvbar", System.Convert.ToChar(166))
@@ -578,7 +576,7 @@ Namespace Graphics.Render
                 .Add("para", System.Convert.ToChar(182))
                 .Add("middot", System.Convert.ToChar(183))
                 .Add("cedil", System.Convert.ToChar(184))
-                .Add("supl", System.Convert.ToChar(185))
+                .Add("sup1", System.Convert.ToChar(185))
                 .Add("ordm", System.Convert.ToChar(186))
                 .Add("raquo", System.Convert.ToChar(187))
                 .Add("frac14", System.Convert.ToChar(188))
@@ -630,7 +628,7 @@ Namespace Graphics.Render
                 .Add("ecirc", System.Convert.ToChar(234))
                 .Add("euml", System.Convert.ToChar(235))
                 .Add("igrave", System.Convert.ToChar(236))
-                .Add("iactue", System.Convert.ToChar(237))
+                .Add("iacute", System.Convert.ToChar(237))
                 .Add("icirc", System.Convert.ToChar(238))
                 .Add("iuml", System.Convert.ToChar(239))
                 .Add("eth", System.Convert.ToChar(240))
