@@ -1,4 +1,5 @@
 Imports System.ComponentModel
+Imports System.Diagnostics
 
 ''' <summary>
 ''' One test for each job in shared/JOBS.md, through the component as a program uses it.
@@ -7,8 +8,9 @@ Public Class JobTests
 
     <Fact>
     Public Sub TrialDialogComesFirstThenTheComponentWorks()
-        Dim closeEnabledAtFirst As Boolean = True, buyNowError As String = ""
+        Dim closeEnabledAtFirst As Boolean = True, buyNowError As String = "", open As Stopwatch = Nothing
         Using bubble As HelpBubble = NewBubble(Sub(dlg)
+                                                   open = Stopwatch.StartNew()
                                                    closeEnabledAtFirst = dlg.Controls.Find("btnClose", True)(0).Enabled
                                                    Try
                                                        CType(dlg.Controls.Find("btnBuyNow", True)(0), Button).PerformClick()
@@ -17,6 +19,7 @@ Public Class JobTests
                                                    End Try
                                                End Sub)
             Assert.False(closeEnabledAtFirst)
+            Assert.InRange(open.ElapsedMilliseconds, 1300L, 5000L)
             Assert.NotEmpty(buyNowError)
             bubble.InitialDelay = 1
             bubble.Show(New Point(300, 300), "works", "", True)
