@@ -21,9 +21,7 @@ Public Class JobTests
             Assert.False(closeEnabledAtFirst)
             Assert.InRange(open.ElapsedMilliseconds, 1300L, 5000L)
             Assert.NotEmpty(buyNowError)
-            bubble.InitialDelay = 1
-            bubble.Show(New Point(300, 300), "works", "", True)
-            Assert.True(WaitFor(AddressOf BalloonShown))
+            ShowAndWait(bubble, "works")
         End Using
     End Sub
 
@@ -78,9 +76,7 @@ Public Class JobTests
     <Fact>
     Public Sub ShowPointsAtThePointUntilHidden()
         Using bubble As HelpBubble = NewBubble()
-            bubble.InitialDelay = 1
-            bubble.Show(New Point(300, 400), "Hello <b>there</b>", "Title", True)
-            Assert.True(WaitFor(AddressOf BalloonShown))
+            ShowAndWait(bubble, "Hello <b>there</b>", New Point(300, 400), "Title")
             Dim size As Size = bubble.WindowSize
             Assert.Equal(Balloon().Size, size)
             Assert.Equal(New Point(270, 400 - size.Height - 5), Balloon().Location)
@@ -107,11 +103,8 @@ Public Class JobTests
         Dim errors As New List(Of String)
         Using bubble As HelpBubble = NewBubble()
             AddHandler bubble.ErrorTrap, Sub(s, e) errors.Add(e.Message)
-            bubble.InitialDelay = 1
-            bubble.Show(New Point(300, 400), "<b>bold</b> <i>it</i> <u>under</u> <s>struck</s> <font face=""Serif"" size=""14"" color=red>RED</font>" & _
-                "<br><a href=""x.htm"">link</a> &copy;&nbsp;&tab;<hr color=blue><input type=checkbox name=a value=1><input type=radio name=r value=2 checked>", "", True)
-            Assert.True(WaitFor(AddressOf BalloonShown))
-            Pump(200)
+            ShowAndWait(bubble, "<b>bold</b> <i>it</i> <u>under</u> <s>struck</s> <font face=""Serif"" size=""14"" color=red>RED</font>" & _
+                "<br><a href=""x.htm"">link</a> &copy;&nbsp;&tab;<hr color=blue><input type=checkbox name=a value=1><input type=radio name=r value=2 checked>")
             Assert.Empty(errors)
             Using shot As Bitmap = Capture(Balloon().Bounds)
                 Assert.True(Has(shot, Function(c) c.R > 200 AndAlso c.G < 80 AndAlso c.B < 80), "red text")
@@ -124,7 +117,6 @@ Public Class JobTests
     Public Sub ClicksInTheBalloonRaiseTheirEvents()
         Dim said As New List(Of String)
         Using bubble As HelpBubble = NewBubble()
-            bubble.InitialDelay = 1
             bubble.DefaultButton = DefaultButtons.Close
             AddHandler bubble.HyperLink_Clicked, Sub(s, e)
                                                      said.Add(e.HRef & "|" & e.HelpNameSpace & "|" & e.Text)
@@ -136,9 +128,7 @@ Public Class JobTests
                                                    e.Checked = False
                                                End Sub
             AddHandler bubble.CloseButton_Clicked, Sub(s, e) said.Add("close")
-            bubble.Show(New Point(300, 400), "<input type=checkbox name=opt value=1> <a href=""topic.htm"" url=""help.chm"">Topic</a>", "", True)
-            Assert.True(WaitFor(AddressOf BalloonShown))
-            Dim b As Rectangle = Balloon().Bounds
+            Dim b As Rectangle = ShowAndWait(bubble, "<input type=checkbox name=opt value=1> <a href=""topic.htm"" url=""help.chm"">Topic</a>")
 
             Click(New Point(b.Left + 31, b.Top + 44))
             Click(New Point(b.Left + 31, b.Top + 44))
@@ -151,7 +141,6 @@ Public Class JobTests
     <Fact>
     Public Sub AppearanceFollowsTheProperties()
         Using bubble As HelpBubble = NewBubble()
-            bubble.InitialDelay = 1
             bubble.BackColor1 = Color.Red
             bubble.BackColor2 = Color.Blue
             bubble.Gradient = Drawing2D.LinearGradientMode.Horizontal
@@ -160,10 +149,7 @@ Public Class JobTests
             bubble.TitleFont = New Font(FontFamily.GenericSansSerif, 14, FontStyle.Bold)
             bubble.Font = New Font(FontFamily.GenericSansSerif, 14, FontStyle.Bold)
             bubble.HelpBubbleWindowType = HelpBubbleWindowTypes.ToolTip
-            bubble.Show(New Point(300, 400), "WWW WWW WWW WWW", "TITLE", True)
-            Assert.True(WaitFor(AddressOf BalloonShown))
-            Pump(200)
-            Dim b As Rectangle = Balloon().Bounds
+            Dim b As Rectangle = ShowAndWait(bubble, "WWW WWW WWW WWW", New Point(300, 400), "TITLE")
             Using shot As Bitmap = Capture(b)
                 Assert.True(Has(shot, Function(c) c.G > 200 AndAlso c.R < 80 AndAlso c.B < 80), "text colour")
                 Assert.True(Has(shot, Function(c) c.R > 200 AndAlso c.G > 200 AndAlso c.B < 80), "title colour")
@@ -222,11 +208,9 @@ Public Class JobTests
     Public Sub DisposeReleasesControlsTimersAndBalloon()
         Dim btn As New Button, box As New TextBox
         Dim bubble As HelpBubble = NewBubble()
-        bubble.InitialDelay = 1
         bubble.SetHelpLines(btn, New String() {"help"})
         bubble.SetHelpLines(box, New String() {"help"})
-        bubble.Show(New Point(300, 400), "shown", "", True)
-        Assert.True(WaitFor(AddressOf BalloonShown))
+        ShowAndWait(bubble, "shown")
         Dim balloonForm As Form = Balloon()
         bubble.Dispose()
         Assert.True(btn.IsDisposed)

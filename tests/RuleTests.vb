@@ -6,14 +6,6 @@ Imports LorveTor.Graphics
 ''' </summary>
 Public Class RuleTests
 
-    Private Shared Function ShowAndWait(ByVal bubble As HelpBubble, ByVal text As String, Optional ByVal at As Point = Nothing) As Rectangle
-        bubble.InitialDelay = 1
-        bubble.Show(If(at.IsEmpty, New Point(300, 600), at), text, "", True)
-        Assert.True(WaitFor(AddressOf BalloonShown))
-        Pump(100)
-        Return Balloon().Bounds
-    End Function
-
     <Fact>
     Public Sub WrapWidthIsChosenFromTheTextLength()
         Using bubble As HelpBubble = NewBubble()

@@ -66,6 +66,17 @@ Module Ui
         Return Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "BalloonForm")
     End Function
 
+    ''' <summary>
+    ''' Shows a persistent balloon at once pointing at at, waits until it is up, and gives its bounds.
+    ''' </summary>
+    Function ShowAndWait(ByVal bubble As HelpBubble, ByVal text As String, Optional ByVal at As Point = Nothing, Optional ByVal title As String = "") As Rectangle
+        bubble.InitialDelay = 1
+        bubble.Show(If(at.IsEmpty, New Point(300, 600), at), text, title, True)
+        Assert.True(WaitFor(AddressOf BalloonShown))
+        Pump(200)
+        Return Balloon().Bounds
+    End Function
+
     Function BalloonShown() As Boolean
         Return Balloon() IsNot Nothing AndAlso Balloon().Visible AndAlso Balloon().Opacity > 0
     End Function
