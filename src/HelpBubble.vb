@@ -318,6 +318,11 @@ Public NotInheritable Class HelpBubble
                 license = Nothing
             End If
 
+            ' The owner's form stops calling into this component.
+            If _ctlOwner IsNot Nothing AndAlso _ctlOwner.FindForm IsNot Nothing Then
+                RemoveHandler _ctlOwner.FindForm.LocationChanged, AddressOf LocationChanged
+            End If
+
             Dim cTl As Control
             Dim idi As IDictionaryEnumerator = _HelpLines.GetEnumerator
 
@@ -561,9 +566,9 @@ Public NotInheritable Class HelpBubble
     ''' <param name="ctl">Printed Control</param>
     Private Sub PositionTalkPoint(ByVal ctl As Control, ByRef formPosition As Point, ByRef talkSpotPosition As TALKPOINTS)
         ' Places the balloon above the anchor when it fits below the top of the screen, otherwise
-        ' below it. It is flipped to the left when its right edge would pass the working-area
-        ' width. Example without a control: anchor (100, 400), a 300 x 150 balloon and a 1920 wide
-        ' area give BottomLeft with the form at (70, 245).
+        ' below it. It is flipped to the left when its right edge would pass the right edge of the
+        ' working area. Example without a control: anchor (100, 400), a 300 x 150 balloon and a
+        ' 1920 wide area give BottomLeft with the form at (70, 245).
         Dim p As Control
         Dim pToScreen As Point
 
@@ -583,7 +588,7 @@ Public NotInheritable Class HelpBubble
         If ctl Is Nothing Then
 
             If pToScreen.Y - balloonHelpForm.Height > 0 Then
-                If pToScreen.X + balloonHelpForm.Width > r3.Width Then
+                If pToScreen.X + balloonHelpForm.Width > r3.Right Then
                     formPosition.X = pToScreen.X - balloonHelpForm.Width + 30 + 4
                     formPosition.Y = pToScreen.Y - balloonHelpForm.Height + 1
 
@@ -597,7 +602,7 @@ Public NotInheritable Class HelpBubble
                     talkSpotPosition = TALKPOINTS.BottomLeft
                 End If
             Else
-                If pToScreen.X + balloonHelpForm.Width > r3.Width Then
+                If pToScreen.X + balloonHelpForm.Width > r3.Right Then
                     formPosition.X = pToScreen.X - balloonHelpForm.Width + 30 + 4
                     formPosition.Y = pToScreen.Y - 5
 
@@ -613,7 +618,7 @@ Public NotInheritable Class HelpBubble
         Else
             'check to see if the ctls Location - balloonHelpForm.Height in the stage has a negative value in the y axis (Y -)
             If p.PointToScreen(ctl.Location).Y - BalloonHelpForm.Height > 0 Then
-                If p.PointToScreen(ctl.Location).X + ctl.Width + balloonHelpForm.Width > r3.Width Then
+                If p.PointToScreen(ctl.Location).X + ctl.Width + balloonHelpForm.Width > r3.Right Then
                     'its off, so take the offset of y and subtract it's width
                     formPosition.X = (p.PointToScreen(ctl.Location).X) - balloonHelpForm.Width + 30 + 4
                     formPosition.Y = p.PointToScreen(ctl.Location).Y - balloonHelpForm.Height + 1
@@ -630,7 +635,7 @@ Public NotInheritable Class HelpBubble
                     talkSpotPosition = TALKPOINTS.BottomLeft
                 End If
             Else
-                If p.PointToScreen(ctl.Location).X + ctl.Width + balloonHelpForm.Width > r3.Width Then
+                If p.PointToScreen(ctl.Location).X + ctl.Width + balloonHelpForm.Width > r3.Right Then
                     'its off, so take the offset of y and subtract it's width
 
                     formPosition.X = (p.PointToScreen(ctl.Location).X) - balloonHelpForm.Width + 30 + 4
@@ -811,8 +816,15 @@ Public NotInheritable Class HelpBubble
 
                 Dim g As System.Drawing.Graphics = .CreateGraphics
 
+                ' The previous owner's form stops moving the balloon; this show's owner, or none,
+                ' takes its place.
+                Try
+                    RemoveHandler _ctlOwner.FindForm.LocationChanged, AddressOf LocationChanged
+                Catch
+
+                End Try
+                _ctlOwner = CtlOwner
                 If CtlOwner IsNot Nothing Then
-                    _ctlOwner = CtlOwner
                     .ParentCtl = CtlOwner
 
                 End If
@@ -832,6 +844,7 @@ Public NotInheritable Class HelpBubble
                     rh = New RenderHTML(ConvertStringArrayToString(.Lines), Font, ForeColor)
                     length = rh.HowManyCharacters(g)
                 Catch ex As Exception
+                    g.Dispose()
                     RaiseEvent ErrorTrap(Me, New HelpBubbleErrorEventArgs(ex.Message, _ctlOwner))
                     Return
                 End Try
@@ -868,13 +881,13 @@ Public NotInheritable Class HelpBubble
                 Dim isOverride As Boolean = False
 
                 ' OverrideWidth from BeforeShow is used only when it exceeds the computed width;
-                ' smaller values are ignored. The bitmap is reallocated only above 1405, which is
-                ' the width BalloonForm allocates in its constructor.
+                ' smaller values are ignored. The bitmap is reallocated only when it is narrower
+                ' than the override width.
                 If bhpse.OverrideWidth > length Then
 
                     length = bhpse.OverrideWidth
 
-                    If length > 1405 Then
+                    If length > .DrawBMP.Width Then
 
                         .RegenBMP(bhpse.OverrideWidth)
 
@@ -982,8 +995,13 @@ Public NotInheritable Class HelpBubble
                 Dim g As System.Drawing.Graphics = .CreateGraphics
 
 
+                Try
+                    RemoveHandler _ctlOwner.FindForm.LocationChanged, AddressOf LocationChanged
+                Catch
+
+                End Try
+                _ctlOwner = CtlOwner
                 If CtlOwner IsNot Nothing Then
-                    _ctlOwner = CtlOwner
                     .ParentCtl = CtlOwner
                 End If
 
@@ -998,6 +1016,7 @@ Public NotInheritable Class HelpBubble
                     rh = New RenderHTML(ConvertStringArrayToString(.Lines), Font, ForeColor)
                     length = rh.HowManyCharacters(g)
                 Catch ex As Exception
+                    g.Dispose()
                     RaiseEvent ErrorTrap(Me, New HelpBubbleErrorEventArgs(ex.Message, _ctlOwner))
                     Return
                 End Try
@@ -1027,7 +1046,7 @@ Public NotInheritable Class HelpBubble
 
                     length = bhpse.OverrideWidth
 
-                    If length > 1405 Then
+                    If length > .DrawBMP.Width Then
 
                         .RegenBMP(bhpse.OverrideWidth)
 
@@ -1137,6 +1156,7 @@ Public NotInheritable Class HelpBubble
                     rh = New RenderHTML(ConvertStringArrayToString(.Lines), Font, ForeColor)
                     length = rh.HowManyCharacters(g)
                 Catch ex As Exception
+                    g.Dispose()
                     RaiseEvent ErrorTrap(Me, New HelpBubbleErrorEventArgs(ex.Message, ctl))
                     Return
                 End Try
@@ -1169,7 +1189,7 @@ Public NotInheritable Class HelpBubble
 
                     length = bhpse.OverrideWidth
 
-                    If length > 1405 Then
+                    If length > .DrawBMP.Width Then
 
                         .RegenBMP(bhpse.OverrideWidth)
 
@@ -1758,6 +1778,7 @@ Public NotInheritable Class HelpBubble
 
                 Dim p As New Pen(TitleForeColor)
                 e.Graphics.DrawString(Me.Title, TitleFont, p.Brush, 20, 20)
+                p.Dispose()
             End If
 
             If _defaultButton <> DefaultButtons.None Then DrawButtons(e.Graphics)
@@ -1774,6 +1795,7 @@ Public NotInheritable Class HelpBubble
         ''' Show sets the window region from it.
         ''' </summary>
         Private Sub BuildOutline()
+            gp.Dispose()
             If Me.HelpBubbleType = HelpBubbleWindowTypes.Balloon Then
                 ' The square type is inset 16 px from the top-left corner.
                 gp = GRect.DrawRoundGraphicPaths(New Rectangle(0, 0, Me._width, Me._height), 14, TalkSpot)
@@ -1982,6 +2004,7 @@ Public NotInheritable Class HelpBubble
 
 
                     End Select
+                    g.Dispose()
 
                 Else
 

@@ -104,7 +104,7 @@ Public Class JobTests
         Using bubble As HelpBubble = NewBubble()
             AddHandler bubble.ErrorTrap, Sub(s, e) errors.Add(e.Message)
             ShowAndWait(bubble, "<b>bold</b> <i>it</i> <u>under</u> <s>struck</s> <font face=""Serif"" size=""14"" color=red>RED</font>" & _
-                "<br><a href=""x.htm"">link</a> &copy;&nbsp;&tab;<hr color=blue><input type=checkbox name=a value=1><input type=radio name=r value=2 checked>")
+                "<br><a href=""x.htm"">link</a> &copy;&nbsp;&tab;<hr color=blue><hr/><hr size=""2""><input type=checkbox name=a value=1><input type=radio name=r value=2 checked>")
             Assert.Empty(errors)
             Using shot As Bitmap = Capture(Balloon().Bounds)
                 Assert.True(Has(shot, Function(c) c.R > 200 AndAlso c.G < 80 AndAlso c.B < 80), "red text")

@@ -59,6 +59,17 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub OuterStylesOutlastFontAndInputAndLinesTakeTheirTallestWord()
+        Using bubble As HelpBubble = NewBubble()
+            Dim width As Func(Of String, Integer) = Function(t) ShowAndWait(bubble, t).Width
+            Assert.Equal(width("<b>x</b><b>WWWWWWWWWW</b>"), width("<b><font color=red>x</font>WWWWWWWWWW</b>"))
+            Assert.Equal(width("<b>x</b><input type=checkbox name=a value=1>WWWWWWWWWW"), width("<b>x<input type=checkbox name=a value=1></b>WWWWWWWWWW"))
+            Dim height As Func(Of String, Integer) = Function(t) ShowAndWait(bubble, t).Height
+            Assert.Equal(height("small <font size=28>BIG</font><br>small"), height("<font size=28>BIG</font> small<br>small"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MalformedHtmlRaisesErrorTrapAndShowsNothing()
         Dim messages As New List(Of String)
         Using bubble As HelpBubble = NewBubble()
@@ -152,13 +163,16 @@ Public Class RuleTests
     Public Sub BeforeShowCancelsRewritesAndWidens()
         Dim btn As New Button With {.Location = New Point(50, 150), .Size = New Size(80, 30)}
         Using bubble As HelpBubble = NewBubble(), frm As Form = NewForm(btn)
-            bubble.InitialDelay = 1
+            ' A narrow balloon first, so the widened one must grow the render buffer again.
+            ShowAndWait(bubble, "narrow")
+            bubble.Hide()
+            bubble.DelayBeforeFadeout = 5000
             bubble.SetHelpLines(btn, New String() {"old help"})
             bubble.SetTitle(btn, "Old")
-            Dim cancel As Boolean = True
+            Dim cancel As Boolean = True, newText As String = "new <b>help</b> " & String.Join(" ", Enumerable.Repeat("word", 30))
             AddHandler bubble.BeforeShow, Sub(s, e)
                                               e.Cancel = cancel
-                                              e.Text = "new <b>help</b>"
+                                              e.Text = newText
                                               e.Title = "New"
                                               e.OverrideWidth = 500
                                           End Sub
@@ -171,7 +185,11 @@ Public Class RuleTests
             MouseTo(btn.PointToScreen(New Point(10, 10)))
             Assert.True(WaitFor(AddressOf BalloonShown))
             Assert.Equal(520, Balloon().Width)
-            Assert.Equal("new <b>help</b>", bubble.GetHelpText(btn))
+            Pump(200)
+            Using shot As Bitmap = Capture(New Rectangle(Balloon().Left + 300, Balloon().Top + 25, 160, 30))
+                Assert.True(Has(shot, Function(c) c.R < 80 AndAlso c.G < 80 AndAlso c.B < 80), "text past the earlier width")
+            End Using
+            Assert.Equal(newText, bubble.GetHelpText(btn))
             Assert.Equal("New", bubble.GetTitle(btn))
         End Using
     End Sub

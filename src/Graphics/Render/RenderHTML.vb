@@ -109,6 +109,7 @@ Namespace Graphics.Render
                 rectDraw = DrawTextToCanvas(g, diffcalc, False, TitleFontSize, TitleWidth, ForceOverrideWidth)
                 Dim lgBrush As New System.Drawing.Drawing2D.LinearGradientBrush(rectDraw, FillColor1, FillColor2, Gradient)
                 g.FillRectangle(lgBrush, rectDraw)
+                lgBrush.Dispose()
 
                 ' Redraw the text to the canvase
                 rectDraw = DrawTextToCanvas(g, diffcalc, True, TitleFontSize, TitleWidth, ForceOverrideWidth)
@@ -154,8 +155,8 @@ Namespace Graphics.Render
         Private Function DrawTextToCanvas(ByVal g As System.Drawing.Graphics, ByVal MaxWidth As Integer, ByVal RenderText As Boolean, ByVal TitleFontSize As Integer, ByVal Titlewidth As Integer, ByVal ForceOverrideWidth As Boolean) As Rectangle
 
             ' Lays out every item in TextRenderCol left to right, wraps at MaxWidth, and returns
-            ' the bubble rectangle. With RenderText False it only measures, but hr lines and
-            ' wrapped checkboxes are still painted.
+            ' the bubble rectangle. With RenderText False it only measures, but hr lines are
+            ' still painted.
             Dim currentHTMLFormat As New HTML.HTMLFormat(Font, ForeColor)
             Dim maxHeight As Integer
             Dim showFont As System.Drawing.Font
@@ -208,6 +209,7 @@ Namespace Graphics.Render
                 ' fontColor starts as Nothing, so the first item always creates a brush.
                 If fontColor Is Nothing OrElse Not fontColor.Color.Equals(currentHTMLFormat.ForeColor) Then
                     ' Load the color only as needed
+                    If fontColor IsNot Nothing Then fontColor.Dispose()
                     fontColor = New SolidBrush(currentHTMLFormat.ForeColor)
                 End If
 
@@ -332,9 +334,6 @@ Namespace Graphics.Render
 
                                     ' Save Line Height
                                     If lineHeight > maxHeight Then maxHeight = lineHeight
-                                    ' The finished height is saved into maxHeight before
-                                    ' lineHeight restarts from this word.
-                                    lineHeight = 0
 
                                     If RenderText Then g.DrawString(textArray(loopCount), currentHTMLFormat.GetFont, fontColor, cursorLoc, sf)
 
@@ -344,8 +343,8 @@ Namespace Graphics.Render
                                     If cursorLoc.X > widthX Then widthX = cursorLoc.X
 
                                     If textSize.Height > lineHeight Then
-                                        ' Text lines get 2 pixels of spacing below the measured
-                                        ' height.
+                                        ' lineHeight is the tallest word on the line so far. Text
+                                        ' lines get 2 pixels of spacing below the measured height.
                                         lineHeight = CInt(textSize.Height) + 2
                                     End If
                                 End If
@@ -363,6 +362,9 @@ Namespace Graphics.Render
 
                                 ' Move cursor down more if it's a line
                                 If currentHTMLFormat.Line Then cursorLoc.Y = cursorLoc.Y + 5
+                                ' The wrapped item opens the next line, so its height starts that
+                                ' line's tallest.
+                                lineHeight = CInt(textSize.Height) + 2
 
                                 If Not currentHTMLFormat.LineBreak And Not currentHTMLFormat.Line And Not currentHTMLFormat.IsInputType Then
                                     If RenderText Then g.DrawString(textArray(loopCount), currentHTMLFormat.GetFont, fontColor, cursorLoc, sf)
@@ -372,7 +374,9 @@ Namespace Graphics.Render
                                     If cursorLoc.X > widthX Then widthX = cursorLoc.X
                                 ElseIf currentHTMLFormat.Line Then
                                     ' Draw a line
-                                    g.DrawLine(New Pen(currentHTMLFormat.ForeColor, 1), cursorLoc.X - 5, cursorLoc.Y, cursorLoc.X + MaxWidth, cursorLoc.Y)
+                                    Using linePen As New Pen(currentHTMLFormat.ForeColor, 1)
+                                        g.DrawLine(linePen, cursorLoc.X - 5, cursorLoc.Y, cursorLoc.X + MaxWidth, cursorLoc.Y)
+                                    End Using
                                     cursorLoc.Y = cursorLoc.Y + 5
                                     cursorLoc.X = 5
                                 ElseIf currentHTMLFormat.IsInputType Then
@@ -394,9 +398,12 @@ Namespace Graphics.Render
                                     ' Load Object with bounds
                                     currentHTMLFormat.InputType.Bounds = bounds
 
-                                    ' This paints a checkbox even for a radio type, and even on
-                                    ' the sizing pass.
-                                    ControlPaint.DrawCheckBox(g, bounds, c)
+                                    ' A radio type gets a radio button, any other type a checkbox.
+                                    If RenderText AndAlso currentHTMLFormat.InputType.Type.ToLower = "radio" Then
+                                        ControlPaint.DrawRadioButton(g, bounds, c)
+                                    ElseIf RenderText Then
+                                        ControlPaint.DrawCheckBox(g, bounds, c)
+                                    End If
                                     cursorLoc.X = cursorLoc.X + 14
 
                                     ' Add the control to the RegionHandler's List Object
@@ -439,6 +446,7 @@ Namespace Graphics.Render
 
             ' Dispose unused objectst
             sf.Dispose()
+            If fontColor IsNot Nothing Then fontColor.Dispose()
 
             Dim rectBorder As Rectangle
 
@@ -553,7 +561,7 @@ Namespace Graphics.Render
                 .Add("quot", System.Convert.ToChar(34))
                 .Add("lt", "<")
                 .Add("gt", ">")
-                .Add("iexcl", "!")
+                .Add("iexcl", System.Convert.ToChar(161))
                 .Add("cent", System.Convert.ToChar(162))
                 .Add("pound", System.Convert.ToChar(163))
                 .Add("curren", System.Convert.ToChar(164))
@@ -919,6 +927,8 @@ Namespace Graphics.Render
 
             Dim loop0 As Integer
             Dim cont As LorveTor.HTML.HTMLFormat
+            ' The formatting in force before each open font tag, restored when it closes
+            Dim fontHolder As New Stack
 
             ' Process HTML Tag - Need to add <HTML> and </<HTML> tags so that the XMLReader has a valid doc to read from
             Dim reader As New StringReader("<HTML>" & _htmlText & "</HTML>")
@@ -976,10 +986,11 @@ Namespace Graphics.Render
                             ' Find out what is before the colon element
 
                             If xmlReader.NodeType = XmlNodeType.EndElement Then
-                                ' A closing font tag resets every attribute to the defaults. That
-                                ' includes bold, italic, underline, strikeout and any open link.
-                                tf = New HTML.HTMLFormat(Font, ForeColor)
+                                ' A closing font tag restores the formatting from before its open
+                                ' tag, so outer bold, italic, underline, strikeout and links stay.
+                                tf = DirectCast(fontHolder.Pop, HTML.HTMLFormat)
                             Else
+                                fontHolder.Push(ObjectCopy(tf))
                                 If xmlReader.HasAttributes Then
                                     ' Process any attributes with this form <TAG ATTR1="1" ATTR2="2">
                                     While xmlReader.MoveToNextAttribute
@@ -1025,9 +1036,10 @@ Namespace Graphics.Render
                             ' Input types can be a Radio Button, CheckBox, or Text Box object
                             If tf.Text.Length > 0 Then TextRenderCol.Add(tf)
 
-                            ' An input starts from the defaults, and tf is reset again after it,
-                            ' so formatting open before the input does not carry past it. An input
-                            ' with no attributes adds nothing to the collection.
+                            ' An input starts from the defaults. The formatting open before it is
+                            ' kept in cont and carries on after it. An input with no attributes
+                            ' adds nothing to the collection.
+                            cont = DirectCast(ObjectCopy(tf), HTML.HTMLFormat)
                             tf = New HTML.HTMLFormat(Font, ForeColor)
                             If xmlReader.HasAttributes Then
                                 ' Process any attributes with this form <TAG ATTR1="1" ATTR2="2">
@@ -1052,10 +1064,8 @@ Namespace Graphics.Render
 
                                 ' Add buttons to the TextRenderCol collection
                                 TextRenderCol.Add(tf)
-
-                                ' Start a new object
-                                tf = New HTML.HTMLFormat(Font, ForeColor)
                             End If
+                            tf = cont
                         ElseIf xmlReader.Name.ToLower = "img" Then
                             'Look for the image
                             cont = New HTML.HTMLFormat(Font, ForeColor)
@@ -1192,12 +1202,12 @@ Namespace Graphics.Render
                     sTagValue = "br /"
                 ElseIf sTagValue.Length > 1 AndAlso sTagValue.Substring(0, 2).ToLower = "hr" Then
                     ' Add trailing / to all close tags (if there are attributes in AHREF tags - add quotes and spaces as necessary
-                    Dim sbHR As New System.Text.StringBuilder(sTagValue.ToLower)
+                    ' A trailing / of a self-closing hr is dropped; the append below puts it back.
+                    Dim sbHR As New System.Text.StringBuilder(sTagValue.ToLower.TrimEnd("/"c, " "c))
                     ' Index 9 is the first character after "hr color=", so an unquoted value gets
                     ' quotes. For example, "hr color=red" becomes hr color="red", and then hr
-                    ' color="red" / after the append below. Chars(9) needs at least ten
-                    ' characters, so a shorter hr tag with extra text throws.
-                    If sbHR.Length > 2 AndAlso sbHR.Chars(9) <> Chr(34) Then
+                    ' color="red" / after the append below. Other hr tags are left as they are.
+                    If sbHR.Length > 9 AndAlso sbHR.ToString.StartsWith("hr color=") AndAlso sbHR.Chars(9) <> Chr(34) Then
                         sbHR.Insert(9, Chr(34), 1)
                         sbHR.Append(Chr(34))
                     End If
