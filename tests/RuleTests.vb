@@ -61,11 +61,10 @@ Public Class RuleTests
     <Fact>
     Public Sub OuterStylesOutlastFontAndInputAndLinesTakeTheirTallestWord()
         Using bubble As HelpBubble = NewBubble()
-            Dim width As Func(Of String, Integer) = Function(t) ShowAndWait(bubble, t).Width
-            Assert.Equal(width("<b>x</b><b>WWWWWWWWWW</b>"), width("<b><font color=red>x</font>WWWWWWWWWW</b>"))
-            Assert.Equal(width("<b>x</b><input type=checkbox name=a value=1>WWWWWWWWWW"), width("<b>x<input type=checkbox name=a value=1></b>WWWWWWWWWW"))
-            Dim height As Func(Of String, Integer) = Function(t) ShowAndWait(bubble, t).Height
-            Assert.Equal(height("small <font size=28>BIG</font><br>small"), height("<font size=28>BIG</font> small<br>small"))
+            Dim size As Func(Of String, Size) = Function(t) ShowAndWait(bubble, t).Size
+            Assert.Equal(size("<b>x</b><b>WWWWWWWWWW</b>"), size("<b><font color=red>x</font>WWWWWWWWWW</b>"))
+            Assert.Equal(size("<b>x</b><input type=checkbox name=a value=1>WWWWWWWWWW"), size("<b>x<input type=checkbox name=a value=1></b>WWWWWWWWWW"))
+            Assert.Equal(size("small <font size=28>BIG</font><br>small"), size("<font size=28>BIG</font> small<br>small"))
         End Using
     End Sub
 
