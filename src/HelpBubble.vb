@@ -1494,7 +1494,7 @@ Public NotInheritable Class HelpBubble
                     Opacity = 0
                     MyBase.Hide()
                     LorveTor.GARLAVIO.WIN32.API.ShowWindow(Me.Handle.ToInt32, _
-                        LorveTor.Common.SWWindowMessages.SW_HIDE)
+                        LorveTor.Common.ShowWindowCommands.SW_HIDE)
                     Exit Sub
                 End If
                 Opacity = Opacity - 0.1
@@ -1504,7 +1504,7 @@ Public NotInheritable Class HelpBubble
                     Opacity = 0
 
                     MyBase.Hide()
-                    LorveTor.GARLAVIO.WIN32.API.ShowWindow(Me.Handle.ToInt32, Common.SWWindowMessages.SW_HIDE)
+                    LorveTor.GARLAVIO.WIN32.API.ShowWindow(Me.Handle.ToInt32, Common.ShowWindowCommands.SW_HIDE)
                 Else
                     .Start()
                 End If
@@ -1656,7 +1656,7 @@ Public NotInheritable Class HelpBubble
 
                 BTN_CLOSE_REGION = New Region(New Rectangle(MaxWidth - BTN_CLOSE_UP.Width, 19, BTN_CLOSE_UP.Width, BTN_CLOSE_UP.Width))
 
-                RHandler.Add(BTN_CLOSE_REGION, btn_close)
+                RegionHandler.Add(BTN_CLOSE_REGION, btn_close)
             End If
 
             If (_defaultButton And DefaultButtons.Question) = DefaultButtons.Question Then
@@ -1669,7 +1669,7 @@ Public NotInheritable Class HelpBubble
 
                 BTN_QUESTION_REGION = New Region(New Rectangle(MaxWidth - BTN_QUESTION_UP.Width, 19, BTN_QUESTION_UP.Width, BTN_QUESTION_UP.Width))
 
-                RHandler.Add(BTN_QUESTION_REGION, btn_question)
+                RegionHandler.Add(BTN_QUESTION_REGION, btn_question)
 
             End If
 
@@ -1683,7 +1683,7 @@ Public NotInheritable Class HelpBubble
 
                 BTN_INFO_REGION = New Region(New Rectangle(MaxWidth - BTN_INFO_UP.Width, 19, BTN_INFO_UP.Width, BTN_INFO_UP.Width))
 
-                RHandler.Add(BTN_INFO_REGION, btn_info)
+                RegionHandler.Add(BTN_INFO_REGION, btn_info)
             End If
 
             ' The window region follows the outline for this show's size and talk spot.
@@ -1691,7 +1691,7 @@ Public NotInheritable Class HelpBubble
             Me.Region = RegionFromPath(gp)
 
             ' Shows without activating, so focus stays in the host form.
-            LorveTor.GARLAVIO.WIN32.API.ShowWindow(Me.Handle.ToInt32, LorveTor.Common.SWWindowMessages.SW_SHOWNOACTIVATE)
+            LorveTor.GARLAVIO.WIN32.API.ShowWindow(Me.Handle.ToInt32, LorveTor.Common.ShowWindowCommands.SW_SHOWNOACTIVATE)
             Opacity = 1
             Me.Invalidate()
 
@@ -1906,7 +1906,7 @@ Public NotInheritable Class HelpBubble
 
         Private Sub BalloonForm_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
 
-            If RHandler.InBounds(e.X, e.Y, MouseOverCtl) Then
+            If RegionHandler.InBounds(e.X, e.Y, MouseOverCtl) Then
 
                 Dim t As HTMLFormat = CType(MouseOverCtl.Tag, HTMLFormat)
                 If Not t Is Nothing Then
@@ -1929,7 +1929,7 @@ Public NotInheritable Class HelpBubble
             'if the point is contained in one, mark the mouse as pressed over it.
 
             'loop for checkbox or radiobuttons
-            If RHandler.InBounds(e.X, e.Y, MouseOverCtl) Then
+            If RegionHandler.InBounds(e.X, e.Y, MouseOverCtl) Then
 
                 IsMousePressed = True
 
@@ -1956,7 +1956,7 @@ Public NotInheritable Class HelpBubble
             'if the point is contained in one, handle the click for it.
 
 
-            If RHandler.InBounds(e.X, e.Y, MouseOverCtl) Then
+            If RegionHandler.InBounds(e.X, e.Y, MouseOverCtl) Then
                 IsMousePressed = False
                 Dim t As HTMLFormat = CType(MouseOverCtl.Tag, HTMLFormat)
 
@@ -1985,9 +1985,9 @@ Public NotInheritable Class HelpBubble
                             RaiseEvent Control_Clicked(sender, hbce)
 
                             ' Checking a radio first clears every radio returned by
-                            ' RHandler.GetAllRadio, not only those that share a name.
+                            ' RegionHandler.GetAllRadio, not only those that share a name.
                             If hbce.Checked Then
-                                Dim ar As ArrayList = RHandler.GetAllRadio()
+                                Dim ar As ArrayList = RegionHandler.GetAllRadio()
                                 Dim i As Integer
                                 For i = 0 To ar.Count - 1
                                     Dim h As HTMLFormat = CType(ar(i), HTMLFormat)

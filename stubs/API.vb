@@ -8,10 +8,10 @@ Namespace GARLAVIO.WIN32
         ''' <summary>
         ''' Shows the window with the handle hWnd, or hides it for SW_HIDE.
         ''' </summary>
-        Public Shared Function ShowWindow(ByVal hWnd As Integer, ByVal nCmdShow As SWWindowMessages) As Boolean
+        Public Shared Function ShowWindow(ByVal hWnd As Integer, ByVal nCmdShow As ShowWindowCommands) As Boolean
             Dim ctl As Control = Control.FromHandle(New IntPtr(hWnd))
             If ctl Is Nothing Then Return False
-            ctl.Visible = nCmdShow <> SWWindowMessages.SW_HIDE
+            ctl.Visible = nCmdShow <> ShowWindowCommands.SW_HIDE
             Return True
         End Function
 

@@ -2,7 +2,7 @@ Namespace Common
     ''' <summary>
     ''' Win32 ShowWindow commands.
     ''' </summary>
-    Friend Enum SWWindowMessages
+    Friend Enum ShowWindowCommands
         SW_HIDE = 0
         SW_SHOWNOACTIVATE = 4
     End Enum

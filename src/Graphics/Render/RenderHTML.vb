@@ -44,7 +44,7 @@ Namespace Graphics.Render
         ''' <remarks></remarks>
         Public Sub New(ByVal Text As String, ByVal defaultFont As Font, ByVal defaultFontColor As Color)
             ' Set tabs
-            Common.RHandler.Clear()
+            Common.RegionHandler.Clear()
             ' Stops are 0, 20, 40 … 1180 pixels. The tab code indexes this array by X \ 20 + 1.
             For loopCnt As Integer = 0 To TabPositions.Length - 1
                 ' Set Tabs for 1/4 of an inch
@@ -322,7 +322,7 @@ Namespace Graphics.Render
                                     ' Regions are added only on the drawing pass, so the sizing
                                     ' pass in the gradient branch registers nothing. The handler
                                     ' is cleared only in the constructor.
-                                    If RenderText Then Common.RHandler.Add(New Region(bounds), buddy)
+                                    If RenderText Then Common.RegionHandler.Add(New Region(bounds), buddy)
 
                                     If cursorLoc.X > widthX Then widthX = cursorLoc.X
 
@@ -412,7 +412,7 @@ Namespace Graphics.Render
                                     buddy.Text = currentHTMLFormat.InputType.Value
                                     buddy.Tag = currentHTMLFormat
                                     bounds.X = bounds.X + 15
-                                    If RenderText Then Common.RHandler.Add(New Region(bounds), buddy)
+                                    If RenderText Then Common.RegionHandler.Add(New Region(bounds), buddy)
                                 End If
                             End If
                         End If
@@ -437,7 +437,7 @@ Namespace Graphics.Render
                             buddy.Text = textArray(loopCount)
                             buddy.Tag = currentHTMLFormat
 
-                            If RenderText Then Common.RHandler.Add(New Region(regionBounds), buddy)
+                            If RenderText Then Common.RegionHandler.Add(New Region(regionBounds), buddy)
 
                         End If
                     Next ' Process next HTML tag

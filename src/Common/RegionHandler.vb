@@ -5,7 +5,7 @@ Namespace Common
     ''' and inputs) tell what was clicked. RenderHTML fills it on each render; BalloonForm
     ''' hit-tests the mouse against it.
     ''' </summary>
-    Friend NotInheritable Class RHandler
+    Friend NotInheritable Class RegionHandler
         Private Shared regions As New ArrayList
         Private Shared controls As New ArrayList
 
