@@ -842,14 +842,14 @@ Public NotInheritable Class HelpBubble
 
                 Try
                     rh = New RenderHTML(ConvertStringArrayToString(.Lines), Font, ForeColor)
-                    length = rh.HowManyCharacters(g)
+                    length = rh.GetSingleLineWidth(g)
                 Catch ex As Exception
                     g.Dispose()
                     RaiseEvent ErrorTrap(Me, New HelpBubbleErrorEventArgs(ex.Message, _ctlOwner))
                     Return
                 End Try
-                ' Maps the character count from RenderHTML to a target balloon width in pixels.
-                ' For example, 700 characters gives 275 and 5000 gives 800. Counts of 8000 or more
+                ' Maps the unwrapped text width from RenderHTML to a target balloon width in
+                ' pixels. For example, 700 gives 275 and 5000 gives 800. Widths of 8000 or more
                 ' are capped at 1200.
                 Select Case length
                     Case Is < 600
@@ -1014,7 +1014,7 @@ Public NotInheritable Class HelpBubble
 
                 Try
                     rh = New RenderHTML(ConvertStringArrayToString(.Lines), Font, ForeColor)
-                    length = rh.HowManyCharacters(g)
+                    length = rh.GetSingleLineWidth(g)
                 Catch ex As Exception
                     g.Dispose()
                     RaiseEvent ErrorTrap(Me, New HelpBubbleErrorEventArgs(ex.Message, _ctlOwner))
@@ -1154,7 +1154,7 @@ Public NotInheritable Class HelpBubble
 
                 Try
                     rh = New RenderHTML(ConvertStringArrayToString(.Lines), Font, ForeColor)
-                    length = rh.HowManyCharacters(g)
+                    length = rh.GetSingleLineWidth(g)
                 Catch ex As Exception
                     g.Dispose()
                     RaiseEvent ErrorTrap(Me, New HelpBubbleErrorEventArgs(ex.Message, ctl))

@@ -19,7 +19,7 @@ Namespace Graphics.Render
     Friend Class RenderHTML
         Private _htmlText As String                                 ' The HTML Text code to be decoded
         ''' <summary>
-        ''' Current formatting while parsing. HowManyCharacters also overwrites it.
+        ''' Current formatting while parsing. GetSingleLineWidth also overwrites it.
         ''' </summary>
         Private tf As HTML.HTMLFormat                                   ' The format of the html text
         ''' <summary>
@@ -69,7 +69,7 @@ Namespace Graphics.Render
             sb.Replace("  ", " ")
 
             'Make tags lower case
-            LowerCaseHMTLTags(sb)
+            LowerCaseHTMLTags(sb)
 
             'Clean Up HTML in case it is garbage
             CleanHTML(sb)
@@ -88,9 +88,7 @@ Namespace Graphics.Render
         ''' </summary>
         Public Sub RenderText(ByRef g As System.Drawing.Graphics, ByVal FillColor1 As Color, ByVal FillColor2 As Color, ByVal Gradient As Drawing2D.LinearGradientMode, ByVal TitleFontSize As Integer, ByVal TitleWidth As Integer, ByVal Width As Integer, ByVal ForceOverrideWidth As Boolean, ByVal defaultFont As Font, ByVal defaultFontColor As Color)
             ' Draws the text to the Canvas so the size of the window can be fully known
-            Dim diffcalc As Integer
             Dim rectDraw As System.Drawing.Rectangle
-            diffcalc = Width
 
             ' Setting these here does not restyle items already parsed; those took their defaults
             ' from the constructor arguments.
@@ -106,17 +104,17 @@ Namespace Graphics.Render
             ' out again with drawing on. The rectangle width is always at least 90.
             If Not (FillColor1.Equals(FillColor2)) Then
                 ' Create a gradient brush to the required size
-                rectDraw = DrawTextToCanvas(g, diffcalc, False, TitleFontSize, TitleWidth, ForceOverrideWidth)
+                rectDraw = DrawTextToCanvas(g, Width, False, TitleFontSize, TitleWidth, ForceOverrideWidth)
                 Dim lgBrush As New System.Drawing.Drawing2D.LinearGradientBrush(rectDraw, FillColor1, FillColor2, Gradient)
                 g.FillRectangle(lgBrush, rectDraw)
                 lgBrush.Dispose()
 
                 ' Redraw the text to the canvase
-                rectDraw = DrawTextToCanvas(g, diffcalc, True, TitleFontSize, TitleWidth, ForceOverrideWidth)
+                rectDraw = DrawTextToCanvas(g, Width, True, TitleFontSize, TitleWidth, ForceOverrideWidth)
                 g.SetClip(rectDraw)
             Else
                 ' Redraw the text to the canvase
-                rectDraw = DrawTextToCanvas(g, diffcalc, True, TitleFontSize, TitleWidth, ForceOverrideWidth)
+                rectDraw = DrawTextToCanvas(g, Width, True, TitleFontSize, TitleWidth, ForceOverrideWidth)
                 g.SetClip(rectDraw)
             End If
         End Sub
@@ -157,7 +155,7 @@ Namespace Graphics.Render
             ' Lays out every item in TextRenderCol left to right, wraps at MaxWidth, and returns
             ' the bubble rectangle. With RenderText False it only measures, but hr lines are
             ' still painted.
-            Dim currentHTMLFormat As New HTML.HTMLFormat(Font, ForeColor)
+            Dim currentHTMLFormat As HTML.HTMLFormat
             Dim maxHeight As Integer
             Dim showFont As System.Drawing.Font
             Dim fontColor As SolidBrush
@@ -170,7 +168,7 @@ Namespace Graphics.Render
             Dim loopCount As Integer
             Dim widthX As Single
             Dim TitleFontHeight As Single
-            Dim sf As New StringFormat
+            Dim sf As StringFormat
             Dim RegionRLCnt As Integer
 
             ' Holds the largest height of that row of text
@@ -223,7 +221,7 @@ Namespace Graphics.Render
                         ' 45 \ 20 + 1 = 3, so X becomes 60. X = 59 also gives 60, so a tab always
                         ' moves at least one pixel. The index stays inside the 60 entries only
                         ' while X is below 1180.
-                        cursorLoc.X = TabPositions(CInt(CInt(cursorLoc.X) \ 20 + 1))   ' 1/4 inch in pixels
+                        cursorLoc.X = TabPositions(CInt(cursorLoc.X) \ 20 + 1)   ' 1/4 inch in pixels
                     Else
                         Dim strWithSpaces As String
                         strWithSpaces = currentHTMLFormat.Text
@@ -482,20 +480,14 @@ Namespace Graphics.Render
             Return rectBorder
         End Function
 
-        Private Function calculateTabs(ByVal cursorLoc As Integer) As Integer
-            Dim nextTab As Integer
-
-        End Function
-
         ''' <summary>
         ''' Returns the summed pixel width of all items as one line, with no wrapping; an input
         ''' counts as 14. An item that throws writes "Error" to the console and adds nothing. It
         ''' reuses the tf field, leaving tf on the last item.
         ''' </summary>
-        Friend Function HowManyCharacters(ByVal g As System.Drawing.Graphics) As Integer
+        Friend Function GetSingleLineWidth(ByVal g As System.Drawing.Graphics) As Integer
             ' Sums the width needed for all text objects (input controls count as 14 pixels)
             Dim loopCount As Integer
-            Dim countZeros As Integer = 0
             Dim txtSize As SizeF
             Dim count As Integer
 
@@ -553,7 +545,7 @@ Namespace Graphics.Render
             ' Load the HTML Char Hex Values
             With HTMLHexCharCol
                 ' nbsp maps to an ordinary space, so layout can still break the line there.
-                .Add("nbsp", "" & System.Convert.ToChar(32) & "")
+                .Add("nbsp", System.Convert.ToChar(32))
                 ' tab maps to the "/tab/" marker, which layout turns into a jump to the next tab
                 ' stop.
                 .Add("tab", "/tab/")
@@ -926,7 +918,7 @@ Namespace Graphics.Render
             End If
 
             Dim loop0 As Integer
-            Dim cont As LorveTor.HTML.HTMLFormat
+            Dim cont As LorveTor.HTML.HTMLFormat = Nothing
             ' The formatting in force before each open font tag, restored when it closes
             Dim fontHolder As New Stack
 
@@ -954,10 +946,8 @@ Namespace Graphics.Render
 
                     ElseIf xmlReader.NodeType = XmlNodeType.EntityReference AndAlso xmlReader.Name <> String.Empty Then
 
-                        cont = New HTML.HTMLFormat(Font, ForeColor)
                         tf.Text = ConvertHTMLEntityToString(xmlReader.Name)
-                        ' CopyObject assigns a deep copy to cont through ByRef, replacing the
-                        ' object created just above.
+                        ' CopyObject assigns a deep copy of tf to cont through ByRef.
                         CopyObject(tf, cont)
                         TextRenderCol.Add(cont)
                         tf.Text = String.Empty
@@ -968,7 +958,6 @@ Namespace Graphics.Render
                         'ignore all white space (and text outside HTML tags)
                         ' ELSE - The String it outsidt the tag body, it has to be printed, so save the string data to the virtual object
                         tf.Text = xmlReader.Value
-                        cont = New HTML.HTMLFormat(Font, ForeColor)
                         CopyObject(tf, cont)
                         'Setup the resulting text object with an identical attributes
                         TextRenderCol.Add(cont)
@@ -1128,9 +1117,6 @@ Namespace Graphics.Render
         ''' Replaces destination with a deep copy of source.
         ''' </summary>
         Private Sub CopyObject(ByVal source As HTML.HTMLFormat, ByRef destination As HTML.HTMLFormat)
-            ' The new obj will hold the context and copy it to the destination text vector
-            Dim newObj As New HTML.HTMLFormat(Font, ForeColor)
-
             destination = DirectCast(ObjectCopy(source), HTML.HTMLFormat)
 
         End Sub
@@ -1140,12 +1126,9 @@ Namespace Graphics.Render
         ''' stored item and the ongoing formatting share no state.
         ''' </summary>
         Private Sub CopyNewAttribute()
-            Dim newObj As New HTML.HTMLFormat(Font, ForeColor)
-
-            newObj = DirectCast(ObjectCopy(tf), HTML.HTMLFormat)
+            Dim newObj As HTML.HTMLFormat = DirectCast(ObjectCopy(tf), HTML.HTMLFormat)
             TextRenderCol.Add(tf)
-            tf = New HTML.HTMLFormat(Font, ForeColor)
-            tf = DirectCast(ObjectCopy(newObj), HTML.HTMLFormat)
+            tf = newObj
             tf.Text = [String].Empty
         End Sub
 
@@ -1177,10 +1160,10 @@ Namespace Graphics.Render
         ''' Lower-cases every tag matching the pattern and turns br, hr and input into self-closing
         ''' XML elements.
         ''' </summary>
-        Private Sub LowerCaseHMTLTags(ByVal sb As System.Text.StringBuilder)
+        Private Sub LowerCaseHTMLTags(ByVal sb As System.Text.StringBuilder)
             ' Makes all HTML tags lower case to make post processing easier later on
             Const REGEXP_HTMLTAG As String = "\<(?<tagName>[a-zA-Z0-9#= \""\'/]*)>"
-            Dim sTagValue, sEndTag As String
+            Dim sTagValue, sOriginalTag As String
             Dim rgTags As New System.Text.RegularExpressions.Regex(REGEXP_HTMLTAG, RegexOptions.Compiled Or RegexOptions.IgnoreCase Or RegexOptions.Multiline)
             Dim startLoc As Integer = 0
             Dim m As Match
@@ -1193,7 +1176,7 @@ Namespace Graphics.Render
             ' angle brackets.
             While Not m Is Nothing AndAlso m.Length + m.Index <> 0
                 sTagValue = m.Groups("tagName").Value
-                sEndTag = sTagValue
+                sOriginalTag = sTagValue
                 ' br, hr and input are made self-closing because XmlTextReader throws when an
                 ' element is still open at the closing wrapper tag. An empty element also gives a
                 ' single Element node with no EndElement, so each of these tags yields exactly one
@@ -1207,9 +1190,9 @@ Namespace Graphics.Render
                     ' Index 9 is the first character after "hr color=", so an unquoted value gets
                     ' quotes. For example, "hr color=red" becomes hr color="red", and then hr
                     ' color="red" / after the append below. Other hr tags are left as they are.
-                    If sbHR.Length > 9 AndAlso sbHR.ToString.StartsWith("hr color=") AndAlso sbHR.Chars(9) <> Chr(34) Then
-                        sbHR.Insert(9, Chr(34), 1)
-                        sbHR.Append(Chr(34))
+                    If sbHR.Length > 9 AndAlso sbHR.ToString.StartsWith("hr color=") AndAlso sbHR.Chars(9) <> ControlChars.Quote Then
+                        sbHR.Insert(9, ControlChars.Quote, 1)
+                        sbHR.Append(ControlChars.Quote)
                     End If
                     sbHR.Append(" /")
 
@@ -1226,7 +1209,7 @@ Namespace Graphics.Render
                     CleanSingleHTMLTag("input", sbINPUT)
 
                     ' Case custom replacements - make all XXX=YYY or AA_BB_CC to "AA_BB_CC"
-                    sbINPUT = sbINPUT.Replace("checked", "checked=""Y""")
+                    sbINPUT.Replace("checked", "checked=""Y""")
 
                     sbINPUT.Append(" /")
 
@@ -1235,7 +1218,7 @@ Namespace Graphics.Render
                 End If
 
                 ' Only replace it if there is a length (set to zero to skip replacement)
-                If sTagValue.Length > 0 Then sb.Replace(sEndTag, sTagValue.ToLower, m.Groups("tagName").Index, m.Groups("tagName").Length)
+                If sTagValue.Length > 0 Then sb.Replace(sOriginalTag, sTagValue.ToLower, m.Groups("tagName").Index, m.Groups("tagName").Length)
 
                 ' Get next valid Match
                 startLoc = m.Index + m.Length
@@ -1244,7 +1227,7 @@ Namespace Graphics.Render
             End While
         End Sub
 
-        Private Sub ConvertHMTLCharacterEntity(ByVal sb As System.Text.StringBuilder)
+        Private Sub ConvertHTMLCharacterEntity(ByVal sb As System.Text.StringBuilder)
             ' Looks for HTML Char Entities like &copy; &#X033; &#Haf4; or any escaped ASCII character and converts
             ' it to a recognizable ascii character.  Returns the escalpe HTML tag and values to the original string
             ' which should be converted to .NET Resources and referenced
@@ -1312,41 +1295,40 @@ Namespace Graphics.Render
             Dim startLoc, count As Integer
             Dim attrs As MatchCollection
             Dim a As Match
-            Dim sTagValue, sEndTag, firstTag, originalAttrs As String
+            Dim sTagValue, sAttributes, sAttribute As String
             Dim m As Match
 
 
             startLoc = 0
             sTagValue = ""
-            firstTag = ""
-            sEndTag = ""
+            sAttribute = ""
+            sAttributes = ""
             m = rgTags.Match(s.ToString, startLoc)
 
             If Not m Is Nothing AndAlso m.Length + m.Index <> 0 Then
 
                 ' Clean out all attributes array
-                sEndTag = m.Groups("attributes").Value
-                originalAttrs = sEndTag
+                sAttributes = m.Groups("attributes").Value
 
-                attrs = rgAttributes.Matches(sEndTag.ToString)
+                attrs = rgAttributes.Matches(sAttributes)
                 For count = 0 To attrs.Count - 1
                     a = attrs(count)
-                    firstTag = a.Value
+                    sAttribute = a.Value
                     ' Example: type=checkbox becomes type="checkbox". An already quoted value does
                     ' not match, because a quote cannot start a value in the attribute pattern.
-                    sTagValue = rgAttributes.Replace(firstTag, a.Groups("attrname").Value & "=""" & a.Groups("attrvalue").Value & """")
-                    If firstTag.Length > 0 Then
+                    sTagValue = rgAttributes.Replace(sAttribute, a.Groups("attrname").Value & "=""" & a.Groups("attrvalue").Value & """")
+                    If sAttribute.Length > 0 Then
                         ' if replacement has occurred - then replace the string
-                        sEndTag = sEndTag.Replace(firstTag, sTagValue)
+                        sAttributes = sAttributes.Replace(sAttribute, sTagValue)
                     End If
                     startLoc = m.Index + m.Length
                 Next
 
-                If sEndTag.Length > 0 Then
+                If sAttributes.Length > 0 Then
                     s.Remove(0, s.Length)
                     s.Append(TagName)
                     s.Append(" ")
-                    s.Append(sEndTag)
+                    s.Append(sAttributes)
                 End If
 
             End If
@@ -1373,31 +1355,31 @@ Namespace Graphics.Render
             Dim startLoc, count As Integer
             Dim attrs As MatchCollection
             Dim a As Match
-            Dim sTagValue, sEndTag, firstTag, originalAttrs As String
+            Dim sTagValue, sAttributes, sAttribute, originalAttrs As String
             Dim m As Match
 
 
             ' Find all HTML Tags - Start from the beginning - when the replacement completes - start searching for the next complete tag after the replaced lenght of the current tag and attribute
             startLoc = 0
             sTagValue = ""
-            firstTag = ""
-            sEndTag = ""
+            sAttribute = ""
+            sAttributes = ""
             m = rgTags.Match(sb.ToString, startLoc)
             ' The loop ends on a failed match, which has Index 0 and Length 0.
             While Not m Is Nothing AndAlso m.Length + m.Index <> 0
 
                 ' Clean out all attributes array
-                sEndTag = m.Groups("attributes").Value
-                originalAttrs = sEndTag
+                sAttributes = m.Groups("attributes").Value
+                originalAttrs = sAttributes
 
-                attrs = rgAttributes.Matches(sEndTag.ToString)
+                attrs = rgAttributes.Matches(sAttributes)
                 For count = 0 To attrs.Count - 1
                     a = attrs(count)
-                    firstTag = a.Value
-                    sTagValue = rgAttributes.Replace(firstTag, a.Groups("attrname").Value & "=""" & a.Groups("attrvalue").Value & """")
-                    If firstTag.Length > 0 Then
+                    sAttribute = a.Value
+                    sTagValue = rgAttributes.Replace(sAttribute, a.Groups("attrname").Value & "=""" & a.Groups("attrvalue").Value & """")
+                    If sAttribute.Length > 0 Then
                         ' if replacement has occurred - then replace the string
-                        sEndTag = sEndTag.Replace(firstTag, sTagValue)
+                        sAttributes = sAttributes.Replace(sAttribute, sTagValue)
                     End If
 
                     ' Get next valid Match
@@ -1417,7 +1399,7 @@ Namespace Graphics.Render
                 If originalAttrs.Length > 0 Then
                     ' The replace is limited to this tag's span, so identical attribute text in
                     ' other tags is handled on its own pass.
-                    sb.Replace(originalAttrs, sEndTag, m.Index, m.Length)
+                    sb.Replace(originalAttrs, sAttributes, m.Index, m.Length)
                 End If
                 ' The search continues from the end of the match as it was before the replacement.
                 m = rgTags.Match(sb.ToString, startLoc)
