@@ -323,17 +323,17 @@ Public NotInheritable Class HelpBubble
                 RemoveHandler _ctlOwner.FindForm.LocationChanged, AddressOf LocationChanged
             End If
 
-            Dim cTl As Control
+            Dim ctl As Control
             Dim idi As IDictionaryEnumerator = _HelpLines.GetEnumerator
 
             While idi.MoveNext
 
-                cTl = CType(idi.Key, Control)
+                ctl = CType(idi.Key, Control)
 
-                RemoveHandler cTl.MouseEnter, AddressOf HelpMouseEnter
-                RemoveHandler cTl.MouseLeave, AddressOf HelpMouseLeave
+                RemoveHandler ctl.MouseEnter, AddressOf HelpMouseEnter
+                RemoveHandler ctl.MouseLeave, AddressOf HelpMouseLeave
 
-                cTl.Dispose()
+                ctl.Dispose()
             End While
 
             TimerAutoPopDelay.Dispose()
@@ -391,16 +391,16 @@ Public NotInheritable Class HelpBubble
     ''' no hover handlers.
     ''' </summary>
     Public Sub SetHelpText(ByVal ctl As Control, ByVal value As String)
-        Dim L As String()
+        Dim lines As String()
 
         If value IsNot Nothing AndAlso value.Length > 0 Then
-            L = value.Split(ControlChars.NullChar)
+            lines = value.Split(ControlChars.NullChar)
         End If
 
         If Not _HelpLines.Contains(ctl) Then
-            _HelpLines.Add(ctl, L)
+            _HelpLines.Add(ctl, lines)
         Else
-            _HelpLines(ctl) = L
+            _HelpLines(ctl) = lines
         End If
     End Sub
 
@@ -413,13 +413,13 @@ Public NotInheritable Class HelpBubble
 
         Dim s As String
         Try
-            Dim b() As String = _HelpLines(ctl)
+            Dim lines() As String = _HelpLines(ctl)
 
             'get the HelpLines
 
-            If b.Length = 0 Then Return Nothing
+            If lines.Length = 0 Then Return Nothing
 
-            s = ConvertStringArrayToString(b)
+            s = ConvertStringArrayToString(lines)
         Catch
             s = Nothing
         End Try
@@ -569,26 +569,26 @@ Public NotInheritable Class HelpBubble
         ' below it. It is flipped to the left when its right edge would pass the right edge of the
         ' working area. Example without a control: anchor (100, 400), a 300 x 150 balloon and a
         ' 1920 wide area give BottomLeft with the form at (70, 245).
-        Dim p As Control
+        Dim parent As Control
         Dim pToScreen As Point
 
-        Dim r3 As Rectangle
+        Dim workingArea As Rectangle
 
         If Not ctl Is Nothing Then
-            r3 = Screen.GetWorkingArea(ctl)
-            p = ctl.Parent
+            workingArea = Screen.GetWorkingArea(ctl)
+            parent = ctl.Parent
             ' ctl must have a Parent, because its Location is in the parent's coordinates and is
             ' converted to screen coordinates through it.
-            pToScreen = p.PointToScreen(ctl.Location)
+            pToScreen = parent.PointToScreen(ctl.Location)
         Else
-            r3 = Screen.GetWorkingArea(formPosition)
+            workingArea = Screen.GetWorkingArea(formPosition)
             pToScreen = formPosition
         End If
 
         If ctl Is Nothing Then
 
             If pToScreen.Y - balloonHelpForm.Height > 0 Then
-                If pToScreen.X + balloonHelpForm.Width > r3.Right Then
+                If pToScreen.X + balloonHelpForm.Width > workingArea.Right Then
                     formPosition.X = pToScreen.X - balloonHelpForm.Width + 30 + 4
                     formPosition.Y = pToScreen.Y - balloonHelpForm.Height + 1
 
@@ -602,7 +602,7 @@ Public NotInheritable Class HelpBubble
                     talkSpotPosition = TALKPOINTS.BottomLeft
                 End If
             Else
-                If pToScreen.X + balloonHelpForm.Width > r3.Right Then
+                If pToScreen.X + balloonHelpForm.Width > workingArea.Right Then
                     formPosition.X = pToScreen.X - balloonHelpForm.Width + 30 + 4
                     formPosition.Y = pToScreen.Y - 5
 
@@ -617,11 +617,11 @@ Public NotInheritable Class HelpBubble
 
         Else
             'check to see if the ctls Location - balloonHelpForm.Height in the stage has a negative value in the y axis (Y -)
-            If p.PointToScreen(ctl.Location).Y - BalloonHelpForm.Height > 0 Then
-                If p.PointToScreen(ctl.Location).X + ctl.Width + balloonHelpForm.Width > r3.Right Then
+            If parent.PointToScreen(ctl.Location).Y - BalloonHelpForm.Height > 0 Then
+                If parent.PointToScreen(ctl.Location).X + ctl.Width + balloonHelpForm.Width > workingArea.Right Then
                     'its off, so take the offset of y and subtract it's width
-                    formPosition.X = (p.PointToScreen(ctl.Location).X) - balloonHelpForm.Width + 30 + 4
-                    formPosition.Y = p.PointToScreen(ctl.Location).Y - balloonHelpForm.Height + 1
+                    formPosition.X = (parent.PointToScreen(ctl.Location).X) - balloonHelpForm.Width + 30 + 4
+                    formPosition.Y = parent.PointToScreen(ctl.Location).Y - balloonHelpForm.Height + 1
 
                     'get the top point right
                     talkSpotPosition = TALKPOINTS.BottomRight
@@ -629,25 +629,25 @@ Public NotInheritable Class HelpBubble
                 Else
                     'fits on screen, we have our offsets
                     'now lets give the end points the right offsets
-                    formPosition.X = (p.PointToScreen(ctl.Location).X + ctl.Width) - 30 - 4
-                    formPosition.Y = p.PointToScreen(ctl.Location).Y - balloonHelpForm.Height + 4
+                    formPosition.X = (parent.PointToScreen(ctl.Location).X + ctl.Width) - 30 - 4
+                    formPosition.Y = parent.PointToScreen(ctl.Location).Y - balloonHelpForm.Height + 4
 
                     talkSpotPosition = TALKPOINTS.BottomLeft
                 End If
             Else
-                If p.PointToScreen(ctl.Location).X + ctl.Width + balloonHelpForm.Width > r3.Right Then
+                If parent.PointToScreen(ctl.Location).X + ctl.Width + balloonHelpForm.Width > workingArea.Right Then
                     'its off, so take the offset of y and subtract it's width
 
-                    formPosition.X = (p.PointToScreen(ctl.Location).X) - balloonHelpForm.Width + 30 + 4
-                    formPosition.Y = p.PointToScreen(ctl.Location).Y + ctl.Height - 2
+                    formPosition.X = (parent.PointToScreen(ctl.Location).X) - balloonHelpForm.Width + 30 + 4
+                    formPosition.Y = parent.PointToScreen(ctl.Location).Y + ctl.Height - 2
 
                     'get the top point right
                     talkSpotPosition = TALKPOINTS.TopRight
                 Else
                     'fits on screen, we have our offsets
                     'now lets give the end points the right offsets
-                    formPosition.X = (p.PointToScreen(ctl.Location).X + ctl.Width) - 30 - 4
-                    formPosition.Y = p.PointToScreen(ctl.Location).Y + ctl.Height - 4
+                    formPosition.X = (parent.PointToScreen(ctl.Location).X + ctl.Width) - 30 - 4
+                    formPosition.Y = parent.PointToScreen(ctl.Location).Y + ctl.Height - 4
 
                     talkSpotPosition = TALKPOINTS.TopLeft
                 End If
@@ -656,12 +656,9 @@ Public NotInheritable Class HelpBubble
     End Sub
     ''' <summary>
     ''' Re-applies the offsets PositionTalkPoint uses, for an already chosen talk spot, without
-    ''' checking whether the balloon still fits on screen. talkSpotPosition is passed by value, so
-    ''' the assignments in each branch never reach the caller.
+    ''' checking whether the balloon still fits on screen.
     ''' </summary>
     Private Sub MoveWindow(ByRef formPosition As Point, ByVal talkSpotPosition As TALKPOINTS)
-
-        Dim r3 As Rectangle = Screen.GetWorkingArea(formPosition)
 
         Dim pToScreen As Point = formPosition
 
@@ -669,16 +666,11 @@ Public NotInheritable Class HelpBubble
             formPosition.X = (pToScreen.X) - balloonHelpForm.Width + 30 + 4
             formPosition.Y = pToScreen.Y - balloonHelpForm.Height + 1
 
-            'get the top point right
-            talkSpotPosition = TALKPOINTS.BottomRight
-
         ElseIf talkSpotPosition = TALKPOINTS.BottomLeft Then
             'fits on screen, we have our offsets
             'now lets give the end points the right offsets
             formPosition.X = (pToScreen.X - 30)
             formPosition.Y = pToScreen.Y - balloonHelpForm.Height - 5
-
-            talkSpotPosition = TALKPOINTS.BottomLeft
 
         ElseIf talkSpotPosition = TALKPOINTS.TopRight Then
             'its off, so take the offset of y and subtract it's width
@@ -686,16 +678,11 @@ Public NotInheritable Class HelpBubble
             formPosition.X = (pToScreen.X) - balloonHelpForm.Width + 30 + 4
             formPosition.Y = pToScreen.Y - 5
 
-            'get the top point right
-            talkSpotPosition = TALKPOINTS.TopRight
-
         ElseIf talkSpotPosition = TALKPOINTS.TopLeft Then
             'fits on screen, we have our offsets
             'now lets give the end points the right offsets
             formPosition.X = pToScreen.X - 30 - 4
             formPosition.Y = pToScreen.Y - 5
-
-            talkSpotPosition = TALKPOINTS.TopLeft
 
         End If
     End Sub
@@ -734,12 +721,12 @@ Public NotInheritable Class HelpBubble
     ''' Handles LocationChanged of the owner's form. A ParentMoved handler can set Handled to take
     ''' over positioning entirely.
     ''' </summary>
-    Private Sub LocationChanged(ByVal system As Object, ByVal e As EventArgs)
+    Private Sub LocationChanged(ByVal sender As Object, ByVal e As EventArgs)
 
-        Dim newe As New HelpBubbleMovingEventArgs(ConvertStringArrayToString(Me.BalloonHelpForm.Lines), Me.BalloonHelpForm.Title, _ctlOwner)
-        RaiseEvent ParentMoved(system, newe)
+        Dim movingArgs As New HelpBubbleMovingEventArgs(ConvertStringArrayToString(Me.BalloonHelpForm.Lines), Me.BalloonHelpForm.Title, _ctlOwner)
+        RaiseEvent ParentMoved(sender, movingArgs)
 
-        If newe.Handled Then Return
+        If movingArgs.Handled Then Return
 
         With BalloonHelpForm
 
@@ -803,10 +790,10 @@ Public NotInheritable Class HelpBubble
         End If
 
 
-        Dim bhpse As New HelpBubblePreShowEventArgs(text, title, Nothing, 0)
-        RaiseEvent BeforeShow(Me, bhpse)
+        Dim preShowArgs As New HelpBubblePreShowEventArgs(text, title, Nothing, 0)
+        RaiseEvent BeforeShow(Me, preShowArgs)
 
-        If bhpse.Cancel Then
+        If preShowArgs.Cancel Then
             Return
         End If
 
@@ -883,13 +870,13 @@ Public NotInheritable Class HelpBubble
                 ' OverrideWidth from BeforeShow is used only when it exceeds the computed width;
                 ' smaller values are ignored. The bitmap is reallocated only when it is narrower
                 ' than the override width.
-                If bhpse.OverrideWidth > length Then
+                If preShowArgs.OverrideWidth > length Then
 
-                    length = bhpse.OverrideWidth
+                    length = preShowArgs.OverrideWidth
 
                     If length > .DrawBMP.Width Then
 
-                        .RegenBMP(bhpse.OverrideWidth)
+                        .RegenBMP(preShowArgs.OverrideWidth)
 
                     End If
                     isOverride = True
@@ -908,10 +895,6 @@ Public NotInheritable Class HelpBubble
                     TitleWidth = 1
                 End If
 
-
-                Dim FillAway As Integer = 0
-
-                If .TitleFont.ToString.Length > 0 Then FillAway = CType(_titleFont.Size, Integer)
 
                 rh.RenderText(g2, Me.BackColor1, Me.BackColor2, _gradient, CType(_titleFont.Size, Integer), TitleWidth, length, isOverride, Me.Font, Me.ForeColor)
                 ' The form size comes from the clip bounds left on g2 after RenderText, so it must
@@ -948,8 +931,8 @@ Public NotInheritable Class HelpBubble
                 g2.Dispose()
                 g.Dispose()
 
-                Dim bhppse As New HelpBubblePostRenderEventArgs(text, title, Nothing, BalloonHelpForm.Size)
-                RaiseEvent AfterRender(Me, bhppse)
+                Dim postRenderArgs As New HelpBubblePostRenderEventArgs(text, title, Nothing, BalloonHelpForm.Size)
+                RaiseEvent AfterRender(Me, postRenderArgs)
                 ReadyToShow = True
 
             End With
@@ -980,10 +963,10 @@ Public NotInheritable Class HelpBubble
             TimerInitialDelay.Start()
         End If
 
-        Dim bhpse As New HelpBubblePreShowEventArgs(text, title, Nothing, 0)
-        RaiseEvent BeforeShow(Me, bhpse)
+        Dim preShowArgs As New HelpBubblePreShowEventArgs(text, title, Nothing, 0)
+        RaiseEvent BeforeShow(Me, preShowArgs)
 
-        If bhpse.Cancel Then
+        If preShowArgs.Cancel Then
             Return
         End If
 
@@ -1042,13 +1025,13 @@ Public NotInheritable Class HelpBubble
                 End If
                 Dim isOverride As Boolean = False
 
-                If bhpse.OverrideWidth > length Then
+                If preShowArgs.OverrideWidth > length Then
 
-                    length = bhpse.OverrideWidth
+                    length = preShowArgs.OverrideWidth
 
                     If length > .DrawBMP.Width Then
 
-                        .RegenBMP(bhpse.OverrideWidth)
+                        .RegenBMP(preShowArgs.OverrideWidth)
 
                     End If
                     isOverride = True
@@ -1060,9 +1043,6 @@ Public NotInheritable Class HelpBubble
                 If TitleWidth = 0 AndAlso Me.DefaultButton <> DefaultButtons.None Then
                     TitleWidth = 1
                 End If
-                Dim FillAway As Integer = 0
-
-                If .TitleFont.ToString.Length > 0 Then FillAway = CType(_titleFont.Size, Integer)
                 rh.RenderText(g2, Me.BackColor1, Me.BackColor2, _gradient, CType(_titleFont.Size, Integer), TitleWidth, length, isOverride, Me.Font, Me.ForeColor)
                 .SetWidth = CType(g2.ClipBounds.Width, Integer)
                 .SetHeight = CType(g2.ClipBounds.Height, Integer)
@@ -1089,8 +1069,8 @@ Public NotInheritable Class HelpBubble
                 g2.Dispose()
                 g.Dispose()
 
-                Dim bhppse As New HelpBubblePostRenderEventArgs(text, title, Nothing, BalloonHelpForm.Size)
-                RaiseEvent AfterRender(Me, bhppse)
+                Dim postRenderArgs As New HelpBubblePostRenderEventArgs(text, title, Nothing, BalloonHelpForm.Size)
+                RaiseEvent AfterRender(Me, postRenderArgs)
                 ReadyToShow = True
 
             End With
@@ -1120,25 +1100,25 @@ Public NotInheritable Class HelpBubble
 
         If Not ctl.Enabled Then Exit Sub
 
-        Dim bhpse As New HelpBubblePreShowEventArgs(GetHelpText(ctl), GetTitle(ctl), ctl, 0)
-        RaiseEvent BeforeShow(Me, bhpse)
+        Dim preShowArgs As New HelpBubblePreShowEventArgs(GetHelpText(ctl), GetTitle(ctl), ctl, 0)
+        RaiseEvent BeforeShow(Me, preShowArgs)
 
-        If bhpse.Cancel Then
+        If preShowArgs.Cancel Then
             Return
         End If
 
         ' Text or title changed in BeforeShow is written back to the control's entries, so the
         ' change also applies to later hovers.
-        If Not bhpse.Text Is Nothing AndAlso Not bhpse.Text.Equals(GetHelpText(ctl)) Then
-            SetHelpText(ctl, bhpse.Text)
+        If Not preShowArgs.Text Is Nothing AndAlso Not preShowArgs.Text.Equals(GetHelpText(ctl)) Then
+            SetHelpText(ctl, preShowArgs.Text)
         End If
 
-        If Not bhpse.Title Is Nothing AndAlso Not bhpse.Title.Equals(GetTitle(ctl)) Then
-            SetTitle(ctl, bhpse.Title)
+        If Not preShowArgs.Title Is Nothing AndAlso Not preShowArgs.Title.Equals(GetTitle(ctl)) Then
+            SetTitle(ctl, preShowArgs.Title)
         End If
 
         Dim HL() As String = GetHelpLines(ctl)
-        Dim s As String = GetTitle(ctl)
+        Dim title As String = GetTitle(ctl)
 
         If Not HL Is Nothing AndAlso HL.Length > 0 Then
             With Me.BalloonHelpForm
@@ -1148,7 +1128,7 @@ Public NotInheritable Class HelpBubble
                 .Opacity = 0
 
                 .Lines = HL
-                .Title = s
+                .Title = title
 
                 Dim rh As RenderHTML, length As Integer
 
@@ -1176,7 +1156,7 @@ Public NotInheritable Class HelpBubble
                         length = 1200
                 End Select
 
-                Dim TitleSF As SizeF = g.MeasureString(s, .TitleFont)
+                Dim TitleSF As SizeF = g.MeasureString(title, .TitleFont)
                 Dim TitleWidth As Integer = CType(TitleSF.Width, Integer)
 
                 If TitleWidth > length Then
@@ -1185,13 +1165,13 @@ Public NotInheritable Class HelpBubble
 
                 Dim isOverride As Boolean = False
 
-                If bhpse.OverrideWidth > length Then
+                If preShowArgs.OverrideWidth > length Then
 
-                    length = bhpse.OverrideWidth
+                    length = preShowArgs.OverrideWidth
 
                     If length > .DrawBMP.Width Then
 
-                        .RegenBMP(bhpse.OverrideWidth)
+                        .RegenBMP(preShowArgs.OverrideWidth)
 
                     End If
                     isOverride = True
@@ -1220,8 +1200,8 @@ Public NotInheritable Class HelpBubble
                 .ParentCtl = ctl
                 g.Dispose()
                 g2.Dispose()
-                Dim bhppse As New HelpBubblePostRenderEventArgs(GetHelpText(ctl), GetTitle(ctl), ctl, BalloonHelpForm.Size)
-                RaiseEvent AfterRender(Me, bhppse)
+                Dim postRenderArgs As New HelpBubblePostRenderEventArgs(GetHelpText(ctl), GetTitle(ctl), ctl, BalloonHelpForm.Size)
+                RaiseEvent AfterRender(Me, postRenderArgs)
                 ReadyToShow = True
 
             End With
@@ -1367,7 +1347,7 @@ Public NotInheritable Class HelpBubble
 
         Private gp As New GraphicsPath
 
-        Private p As New Pen(Color.Black, 1)
+        Private outlinePen As New Pen(Color.Black, 1)
 
         ''' <summary>
         ''' Loaded from resources embedded beside this type. Constructing the form fails if any of
@@ -1398,7 +1378,7 @@ Public NotInheritable Class HelpBubble
             WaitToHideTimer.Interval = DelayBeforeFadeout
 
             AddHandler HideTimer.Tick, AddressOf HideTick
-            AddHandler WaitToHideTimer.Tick, AddressOf WaittoHideTick
+            AddHandler WaitToHideTimer.Tick, AddressOf WaitToHideTick
 
             With Me
                 .FormBorderStyle = FormBorderStyle.None
@@ -1420,7 +1400,7 @@ Public NotInheritable Class HelpBubble
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             Try
                 gp.Dispose()
-                p.Dispose()
+                outlinePen.Dispose()
                 TitleFont.Dispose()
                 WaitToHideTimer.Stop()
 
@@ -1476,7 +1456,7 @@ Public NotInheritable Class HelpBubble
         ''' <summary>
         ''' DelayBeforeFadeout elapses once, then the fade begins.
         ''' </summary>
-        Private Sub WaittoHideTick(ByVal sender As Object, ByVal e As EventArgs)
+        Private Sub WaitToHideTick(ByVal sender As Object, ByVal e As EventArgs)
             WaitToHideTimer.Stop()
             HideTimer.Start()
         End Sub
@@ -1518,13 +1498,13 @@ Public NotInheritable Class HelpBubble
                 ' 6.1 gives 61 and 10.0 gives 100. Majors below 5 give 40 or less. Only values
                 ' above 50 get the shadow.
                 Dim Version As New StringBuilder(System.Environment.OSVersion.Version.Major.ToString)
-                If CType(Version.ToString, Integer) >= CType(5, Integer) Then
+                If CType(Version.ToString, Integer) >= 5 Then
                     Version.Append(System.Environment.OSVersion.Version.Minor.ToString)
                 Else
                     Version.Append("0")
                 End If
 
-                If ShowShadow And CType(Version.ToString, Integer) > CType(50, Integer) Then
+                If ShowShadow And CType(Version.ToString, Integer) > 50 Then
                     Const CS_DROPSHADOW As Integer = 133128
                     Dim cp As CreateParams = MyBase.CreateParams
                     ' ClassStyle is replaced, not combined. CreateParams is read when the handle
@@ -1776,16 +1756,16 @@ Public NotInheritable Class HelpBubble
 
             If Not Me.Title Is Nothing AndAlso Me.Title.Length > 0 Then
 
-                Dim p As New Pen(TitleForeColor)
-                e.Graphics.DrawString(Me.Title, TitleFont, p.Brush, 20, 20)
-                p.Dispose()
+                Dim titlePen As New Pen(TitleForeColor)
+                e.Graphics.DrawString(Me.Title, TitleFont, titlePen.Brush, 20, 20)
+                titlePen.Dispose()
             End If
 
             If _defaultButton <> DefaultButtons.None Then DrawButtons(e.Graphics)
 
             ' Draw balloon graphics path...
             BuildOutline()
-            e.Graphics.DrawPath(p, gp)
+            e.Graphics.DrawPath(outlinePen, gp)
 
             MyBase.OnPaint(e)
         End Sub
@@ -1964,29 +1944,29 @@ Public NotInheritable Class HelpBubble
 
 
                     Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(_RenderBMP)
-                    Dim hbce As HelpBubbleControlEventArgs
+                    Dim controlArgs As HelpBubbleControlEventArgs
                     Select Case t.InputType.Type.ToLower
 
                         Case "checkbox"
 
-                            hbce = New HelpBubbleControlEventArgs("CheckBox", t.InputType.Name, t.InputType.Value, t.InputType.Checked)
-                            RaiseEvent Control_Clicked(sender, hbce)
+                            controlArgs = New HelpBubbleControlEventArgs("CheckBox", t.InputType.Name, t.InputType.Value, t.InputType.Checked)
+                            RaiseEvent Control_Clicked(sender, controlArgs)
 
                             ' Writes back whatever the Control_Clicked handler left in Value and
                             ' Checked.
-                            t.InputType.Value = hbce.Value
-                            t.InputType.Checked = hbce.Checked
+                            t.InputType.Value = controlArgs.Value
+                            t.InputType.Checked = controlArgs.Checked
                             ReDrawCheckBox(g, t)
 
 
                         Case "radio"
 
-                            hbce = New HelpBubbleControlEventArgs("Radio", t.InputType.Name, t.InputType.Value, t.InputType.Checked)
-                            RaiseEvent Control_Clicked(sender, hbce)
+                            controlArgs = New HelpBubbleControlEventArgs("Radio", t.InputType.Name, t.InputType.Value, t.InputType.Checked)
+                            RaiseEvent Control_Clicked(sender, controlArgs)
 
                             ' Checking a radio first clears every radio returned by
                             ' RegionHandler.GetAllRadio, not only those that share a name.
-                            If hbce.Checked Then
+                            If controlArgs.Checked Then
                                 Dim ar As ArrayList = RegionHandler.GetAllRadio()
                                 Dim i As Integer
                                 For i = 0 To ar.Count - 1
@@ -1998,8 +1978,8 @@ Public NotInheritable Class HelpBubble
 
                             End If
 
-                            t.InputType.Value = hbce.Value
-                            t.InputType.Checked = hbce.Checked
+                            t.InputType.Value = controlArgs.Value
+                            t.InputType.Checked = controlArgs.Checked
                             ReDrawRadio(g, t)
 
 
