@@ -318,10 +318,7 @@ Public NotInheritable Class HelpBubble
                 license = Nothing
             End If
 
-            ' The owner's form stops calling into this component.
-            If _ctlOwner IsNot Nothing AndAlso _ctlOwner.FindForm IsNot Nothing Then
-                RemoveHandler _ctlOwner.FindForm.LocationChanged, AddressOf LocationChanged
-            End If
+            UnhookOwner()
 
             Dim ctl As Control
             Dim idi As IDictionaryEnumerator = _HelpLines.GetEnumerator
@@ -748,6 +745,15 @@ Public NotInheritable Class HelpBubble
     End Sub
 
     ''' <summary>
+    ''' The owner's form stops moving the balloon and calling into this component.
+    ''' </summary>
+    Private Sub UnhookOwner()
+        If _ctlOwner IsNot Nothing AndAlso _ctlOwner.FindForm IsNot Nothing Then
+            RemoveHandler _ctlOwner.FindForm.LocationChanged, AddressOf LocationChanged
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Hides the currently active Balloon (used for a persistant balloon help)
     ''' </summary>
     Public Sub Hide()
@@ -803,13 +809,8 @@ Public NotInheritable Class HelpBubble
 
                 Dim g As System.Drawing.Graphics = .CreateGraphics
 
-                ' The previous owner's form stops moving the balloon; this show's owner, or none,
-                ' takes its place.
-                Try
-                    RemoveHandler _ctlOwner.FindForm.LocationChanged, AddressOf LocationChanged
-                Catch
-
-                End Try
+                ' This show's owner, or none, takes the previous owner's place.
+                UnhookOwner()
                 _ctlOwner = CtlOwner
                 If CtlOwner IsNot Nothing Then
                     .ParentCtl = CtlOwner
@@ -978,11 +979,7 @@ Public NotInheritable Class HelpBubble
                 Dim g As System.Drawing.Graphics = .CreateGraphics
 
 
-                Try
-                    RemoveHandler _ctlOwner.FindForm.LocationChanged, AddressOf LocationChanged
-                Catch
-
-                End Try
+                UnhookOwner()
                 _ctlOwner = CtlOwner
                 If CtlOwner IsNot Nothing Then
                     .ParentCtl = CtlOwner

@@ -1028,7 +1028,7 @@ Namespace Graphics.Render
                             ' An input starts from the defaults. The formatting open before it is
                             ' kept in cont and carries on after it. An input with no attributes
                             ' adds nothing to the collection.
-                            cont = DirectCast(ObjectCopy(tf), HTML.HTMLFormat)
+                            CopyObject(tf, cont)
                             tf = New HTML.HTMLFormat(Font, ForeColor)
                             If xmlReader.HasAttributes Then
                                 ' Process any attributes with this form <TAG ATTR1="1" ATTR2="2">
